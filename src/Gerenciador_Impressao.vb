@@ -1,7 +1,7 @@
 Imports System.IO
 Module Gerenciador_Impressao
     Public UsarCLS As ClassesMisterChefNet.ClasseFuncoesGerais = New ClassesMisterChefNet.ClasseFuncoesGerais()
-    Public AplicarDoEvents As String = UsarCLS.CampoRetornoINI("Gerenciador Impressao", "Doevents", "1", "C:\Ms\MisterChefNet\misterchefnet.ini")
+    Public AplicarDoEvents As String = UsarCLS.LeDadoArquivoIni("Gerenciador Impressao", "Doevents", "1", "C:\Ms\MisterChefNet\misterchefnet.ini")
     Private Symbols(32) As String
     Public Mensagem As String
     Public GravaErro As Boolean = UsarCLS.CBool2(UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "Erro", "0", UsarCLS.arqConfig))
@@ -178,7 +178,7 @@ Module Gerenciador_Impressao
                 While True
                     sts = Ferramenta.SerialStatus
                     If sts = -1 Then
-                        UsarCLS.Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 1")
+                        Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 1")
                         Verifica_Status_Porta = "Problemas ao abrir a porta."
                         Exit Function
                     End If
@@ -187,7 +187,7 @@ Module Gerenciador_Impressao
                     Else
                         If Tentativa_Com > 300 Then
                             Verifica_Status_Porta = "Problemas de comunicação ou falta de papel."
-                            UsarCLS.Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 10")
+                            Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 10")
                             Exit Function
                         Else
                             Select Case ModeloImpressora
@@ -212,7 +212,7 @@ Module Gerenciador_Impressao
                             Else
                                 If Tentativa_Com > 300 Then
                                     Verifica_Status_Porta = "Problemas de comunicação ou falta de papel."
-                                    UsarCLS.Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 2")
+                                    Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 2")
                                     Exit Function
                                 Else
                                     Tentativa_Com = Tentativa_Com + 1
@@ -238,7 +238,7 @@ Module Gerenciador_Impressao
                             Else
                                 If Tentativa_Com > 300 Then
                                     Verifica_Status_Porta = "Problemas de comunicação ou falta de papel."
-                                    UsarCLS.Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 12")
+                                    Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 12")
                                     Exit Function
                                 Else
                                     Tentativa_Com = Tentativa_Com + 1
@@ -253,7 +253,7 @@ Module Gerenciador_Impressao
             sts = Ferramenta.ParallelStatus
             If sts = -1 Then
                 Verifica_Status_Porta = "Problemas ao abrir a porta."
-                UsarCLS.Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 4")
+                Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 4")
                 Exit Function
             End If
 
@@ -262,7 +262,7 @@ Module Gerenciador_Impressao
 
             If sts And AsyncCTSDet Then
                 Verifica_Status_Porta = "Problemas de comunicação impressora em off line ou desligada."
-                UsarCLS.Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 5")
+                Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 5")
                 Exit Function
             Else
                 Verifica_Status_Porta = ""
@@ -272,7 +272,7 @@ Module Gerenciador_Impressao
                 Verifica_Status_Porta = ""
             Else
                 Verifica_Status_Porta = "Problemas de comunicação ou falta de papel."
-                UsarCLS.Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 6")
+                Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 6")
                 Exit Function
             End If
 
@@ -285,7 +285,7 @@ Module Gerenciador_Impressao
 
             If sts And AsyncDSRDet Then
                 Verifica_Status_Porta = "Problemas de comunicação impressora em off line ou desligada."
-                UsarCLS.Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 7")
+                Grava_Arquivo_Texto("c:\ms\misterchefnet\statusporta.txt", "Ponto 7")
                 Exit Function
             Else
                 Verifica_Status_Porta = ""
