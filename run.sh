@@ -17,7 +17,7 @@ test)
   ;;
 start)
   dotnet build src/GerenciadordeImpressao.vbproj
-  mkdir -p trabalho/spool && cd trabalho
+  mkdir -p trabalho/Impressao && cd trabalho
   [ -f "$INI" ] || cp ../src/misterchefnet.ini "$INI"
   [ -n "$DISPLAY" ] || SEM_TELA="xvfb-run -a"
   $SEM_TELA mono ../src/bin/Debug/net48/GerenciadordeImpressao.exe

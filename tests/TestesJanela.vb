@@ -1,0 +1,35 @@
+Public Module Arquivos_De_Teste
+    ' Arquivo de impressão: 1 origem, 3 porta, 4 modelo, 5 checagem, 16 em diante as linhas, 999 no fim.
+    Public Function Arquivo_Impressao(ByVal Porta As String, ByVal Modelo As String, ByVal Checagem As String, ByVal ParamArray Linhas As String()) As String
+        Return String.Join(vbCrLf, {"CAIXA", "", Porta, Modelo, Checagem, "", "", "", "", "", "", "", "0", "0", ""}.Concat(Linhas)) & vbCrLf & "999" & vbCrLf
+    End Function
+
+    Public Function Imprime_Pela_Janela(ByVal Texto As String) As Frm_Gerenciador_Impressao
+        Dim Janela As New Frm_Gerenciador_Impressao()
+        Janela.Relogio.Stop()
+        Janela.Pasta_Impressao = Directory.CreateDirectory("Impressao_" & Guid.NewGuid.ToString("N")).FullName
+        File.WriteAllText(Path.Combine(Janela.Pasta_Impressao, "pedido.txt"), Texto)
+        Janela.Imprime_Pasta()
+        Return Janela
+    End Function
+
+    Public Function Porta_Nova() As String
+        Return "COM_" & Guid.NewGuid.ToString("N")
+    End Function
+End Module
+
+Public Class TestesJanela
+    <Fact> Public Sub Arquivo_Da_Pasta_E_Impresso_Na_Porta_Apagado_E_Listado()
+        Dim Porta As String = Porta_Nova()
+        Dim Janela = Imprime_Pela_Janela(Arquivo_Impressao(Porta, "EPSON TM200", "1", "<27>E1PEDIDO", "99702", "998<27>m"))
+        Assert.Equal(Chr(27) & "E1PEDIDO" & vbLf & vbCrLf & vbCrLf & Chr(27) & "m" & vbLf, File.ReadAllText(Porta, Text.Encoding.GetEncoding(1252)))
+        Assert.Empty(Directory.GetFiles(Janela.Pasta_Impressao))
+        Assert.Equal("Impresso", Janela.Lista_Impressos.Items(0).SubItems(2).Text)
+    End Sub
+
+    <Fact> Public Sub Porta_Que_Nao_Abre_Deixa_O_Arquivo_E_Lista_Nao_Impresso()
+        Dim Janela = Imprime_Pela_Janela(Arquivo_Impressao("nao_existe/LPT1", "EPSON TM200", "0", "PEDIDO"))
+        Assert.Single(Directory.GetFiles(Janela.Pasta_Impressao))
+        Assert.StartsWith("Não impresso", Janela.Lista_Impressos.Items(0).SubItems(2).Text)
+    End Sub
+End Class
