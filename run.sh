@@ -13,7 +13,7 @@ test)
   dotnet build tests/Testes.vbproj
   cd tests/bin/Debug/net48
   cp ../../../../src/misterchefnet.ini "$INI"
-  xvfb-run -a mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe Testes.dll -noshadow
+  xvfb-run -a mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe Testes.dll -noshadow -parallel none
   ;;
 start)
   dotnet build src/GerenciadordeImpressao.vbproj

@@ -33,3 +33,29 @@ Public Class TestesJanela
         Assert.StartsWith("Não impresso", Janela.Lista_Impressos.Items(0).SubItems(2).Text)
     End Sub
 End Class
+
+Public Class TestesDll
+    Private Function Imprime_Pela_Dll(ByVal Texto As String) As Frm_Gerenciador_Impressao
+        Dim Ini As String = File.ReadAllText(UsarCLS.arqConfig)
+        Try
+            File.WriteAllText(UsarCLS.arqConfig, Ini.Replace("UsarDll=0", "UsarDll=1"))
+            Return Imprime_Pela_Janela(Texto)
+        Finally
+            File.WriteAllText(UsarCLS.arqConfig, Ini)
+        End Try
+    End Function
+
+    <Fact> Public Sub Bematech_4000_Imprime_Pela_Dll_Com_Margem_Avanco_E_Corte()
+        Dim Porta As String = Porta_Nova()
+        Dim Janela = Imprime_Pela_Dll(Arquivo_Impressao(Porta, "BEMATECH 4000 TH", "0", "PEDIDO", "99702", "998"))
+        Dim Fim As String = Chr(27) & "W0"
+        Assert.Equal("     PEDIDO" & vbLf & vbCr & Fim & vbCrLf & vbCrLf & Fim & Chr(27) & "i", File.ReadAllText(Porta))
+        Assert.Empty(Directory.GetFiles(Janela.Pasta_Impressao))
+    End Sub
+
+    <Fact> Public Sub Bematech_4000_Com_Checagem_E_Porta_Que_Nao_Abre_Nao_Imprime()
+        Dim Janela = Imprime_Pela_Dll(Arquivo_Impressao("nao_existe/COM1", "BEMATECH 4000 TH", "1", "PEDIDO"))
+        Assert.Single(Directory.GetFiles(Janela.Pasta_Impressao))
+        Assert.StartsWith("Não impresso", Janela.Lista_Impressos.Items(0).SubItems(2).Text)
+    End Sub
+End Class
