@@ -2,7 +2,7 @@ Imports System.IO
 Module Gerenciador_Impressao
     Public UsarCLS As ClassesMisterChefNet.ClasseFuncoesGerais = New ClassesMisterChefNet.ClasseFuncoesGerais()
     Public AplicarDoEvents As String = UsarCLS.LeDadoArquivoIni("Gerenciador Impressao", "Doevents", "1", "C:\Ms\MisterChefNet\misterchefnet.ini")
-    Private Symbols(32) As String
+    Private Symbols() As String = Split("NUL,SOH,STX,ETX,EOT,ENQ,ACK,BEL,BS>,HT>,LF>,VT>,FF>,CR>,SO>,SI>,DLE,DC1,DC2,DC3,DC4,NAK,SYN,ETB,CAN,EM>,SUB,ESC,FS>,GS>,RS>,US>", ",")
     Public Mensagem As String
     Public GravaErro As Boolean = UsarCLS.CBool2(UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "Erro", "0", UsarCLS.arqConfig))
 

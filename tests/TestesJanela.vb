@@ -27,6 +27,12 @@ Public Class TestesJanela
         Assert.Equal("Impresso", Janela.Lista_Impressos.Items(0).SubItems(2).Text)
     End Sub
 
+    <Fact> Public Sub Codigos_Com_Nome_Viram_Bytes()
+        Dim Porta As String = Porta_Nova()
+        Imprime_Pela_Janela(Arquivo_Impressao(Porta, "EPSON TM200", "0", "A<ESC>a1B<GS>V0C<LF>D<27>E"))
+        Assert.Equal("A" & Chr(27) & "a1B" & Chr(29) & "V0C" & Chr(10) & "D" & Chr(27) & "E" & vbLf, File.ReadAllText(Porta))
+    End Sub
+
     <Fact> Public Sub Porta_Que_Nao_Abre_Deixa_O_Arquivo_E_Lista_Nao_Impresso()
         Dim Janela = Imprime_Pela_Janela(Arquivo_Impressao("nao_existe/LPT1", "EPSON TM200", "0", "PEDIDO"))
         Assert.Single(Directory.GetFiles(Janela.Pasta_Impressao))
