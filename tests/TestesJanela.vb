@@ -13,6 +13,16 @@ Public Module Arquivos_De_Teste
         Return Janela
     End Function
 
+    Public Function Com_Ini(Of T)(ByVal De As String, ByVal Para As String, ByVal Acao As Func(Of T)) As T
+        Dim Ini As String = File.ReadAllText(UsarCLS.arqConfig)
+        Try
+            File.WriteAllText(UsarCLS.arqConfig, Ini.Replace(De, Para))
+            Return Acao()
+        Finally
+            File.WriteAllText(UsarCLS.arqConfig, Ini)
+        End Try
+    End Function
+
     Public Function Porta_Nova() As String
         Return "COM_" & Guid.NewGuid.ToString("N")
     End Function
@@ -42,13 +52,7 @@ End Class
 
 Public Class TestesDll
     Private Function Imprime_Pela_Dll(ByVal Texto As String) As Frm_Gerenciador_Impressao
-        Dim Ini As String = File.ReadAllText(UsarCLS.arqConfig)
-        Try
-            File.WriteAllText(UsarCLS.arqConfig, Ini.Replace("UsarDll=0", "UsarDll=1"))
-            Return Imprime_Pela_Janela(Texto)
-        Finally
-            File.WriteAllText(UsarCLS.arqConfig, Ini)
-        End Try
+        Return Com_Ini("UsarDll=0", "UsarDll=1", Function() Imprime_Pela_Janela(Texto))
     End Function
 
     <Fact> Public Sub Bematech_4000_Imprime_Pela_Dll_Com_Margem_Avanco_E_Corte()

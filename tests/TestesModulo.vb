@@ -52,3 +52,23 @@ Public Class TestesModulo
         Assert.Equal("0", UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "UsarDll", "0", "teste.ini"))
     End Sub
 End Class
+
+Public Class TestesNumeroControle
+    <Fact> Public Sub Dois_Numeros_Crescentes_Com_O_Destino_Gravado()
+        Dim Primeiro As String = Gerar_Numero_Controle_Impresso("COZINHA")
+        Dim Segundo As String = Gerar_Numero_Controle_Impresso("D'BAR")
+        Assert.True(CInt(Segundo) > CInt(Primeiro))
+        Assert.Equal("D'BAR", Procura_Campo(UsarCLS.ConexaoMDB, "Select Destino from [Status Impressão] where Contador=" & Segundo, "Destino"))
+    End Sub
+
+    <Fact> Public Sub Sem_Servidor_Da_Vazio_E_Diz_Por_Que()
+        Mensagem = ""
+        Assert.Equal("", Com_Ini("127.0.0.1,14330", "127.0.0.1,1;Connect Timeout=1", Function() Gerar_Numero_Controle_Impresso("COZINHA")))
+        Assert.NotEqual("", Mensagem)
+    End Sub
+
+    <Fact> Public Sub Insert_Recusado_Pelo_Servidor_Da_Falso_E_Diz_Por_Que()
+        Assert.False(Inserir_Registro(UsarCLS.ConexaoMDB, "Insert into [Sem Tabela] (Destino) Values ('BAR')"))
+        Assert.Contains("Sem Tabela", Mensagem)
+    End Sub
+End Class
