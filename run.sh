@@ -3,8 +3,8 @@
 # bash run.sh start: instala o que falta, compila e inicia o gerenciador na pasta trabalho/.
 set -e
 cd "$(dirname "$0")"
-if ! command -v mono >/dev/null || ! command -v xvfb-run >/dev/null; then
-  apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y mono-complete xvfb xauth
+if ! command -v mono >/dev/null || ! command -v xvfb-run >/dev/null || ! command -v gcc >/dev/null; then
+  apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y mono-complete xvfb xauth gcc
 fi
 export LANG=pt_BR.UTF-8
 INI='C:\Ms\MisterChefNet\misterchefnet.ini'

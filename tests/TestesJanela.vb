@@ -13,6 +13,12 @@ Public Module Arquivos_De_Teste
         Return Janela
     End Function
 
+    ' O arquivo fica na pasta e a lista diz que não imprimiu.
+    Public Sub Confere_Nao_Impresso(ByVal Janela As Frm_Gerenciador_Impressao)
+        Assert.Single(Directory.GetFiles(Janela.Pasta_Impressao))
+        Assert.StartsWith("Não impresso", Janela.Lista_Impressos.Items(0).SubItems(2).Text)
+    End Sub
+
     Public Function Com_Ini(Of T)(ByVal De As String, ByVal Para As String, ByVal Acao As Func(Of T)) As T
         Dim Ini As String = File.ReadAllText(UsarCLS.arqConfig)
         Try
@@ -44,9 +50,7 @@ Public Class TestesJanela
     End Sub
 
     <Fact> Public Sub Porta_Que_Nao_Abre_Deixa_O_Arquivo_E_Lista_Nao_Impresso()
-        Dim Janela = Imprime_Pela_Janela(Arquivo_Impressao("nao_existe/LPT1", "EPSON TM200", "0", "PEDIDO"))
-        Assert.Single(Directory.GetFiles(Janela.Pasta_Impressao))
-        Assert.StartsWith("Não impresso", Janela.Lista_Impressos.Items(0).SubItems(2).Text)
+        Confere_Nao_Impresso(Imprime_Pela_Janela(Arquivo_Impressao("nao_existe/LPT1", "EPSON TM200", "0", "PEDIDO")))
     End Sub
 End Class
 
@@ -64,8 +68,6 @@ Public Class TestesDll
     End Sub
 
     <Fact> Public Sub Bematech_4000_Com_Checagem_E_Porta_Que_Nao_Abre_Nao_Imprime()
-        Dim Janela = Imprime_Pela_Dll(Arquivo_Impressao("nao_existe/COM1", "BEMATECH 4000 TH", "1", "PEDIDO"))
-        Assert.Single(Directory.GetFiles(Janela.Pasta_Impressao))
-        Assert.StartsWith("Não impresso", Janela.Lista_Impressos.Items(0).SubItems(2).Text)
+        Confere_Nao_Impresso(Imprime_Pela_Dll(Arquivo_Impressao("nao_existe/COM1", "BEMATECH 4000 TH", "1", "PEDIDO")))
     End Sub
 End Class
