@@ -9,13 +9,14 @@ fi
 export LANG=pt_BR.UTF-8
 INI='C:\Ms\MisterChefNet\misterchefnet.ini'
 RAIZ=$PWD
+PORTA_SQL=14330 # a porta da ConexaoMDB em src/misterchefnet.ini
 # Stand-in do SQL Server na porta da string de conexão do INI; termina com o script.
 inicia_servidor_sql() {
   dotnet build "$RAIZ/stubs/ServidorSql/ServidorSql.vbproj"
-  mono "$RAIZ/stubs/ServidorSql/bin/Debug/net48/ServidorSql.exe" 14330 "$RAIZ/src/Status_Impressao.sql" "$1" &
+  mono "$RAIZ/stubs/ServidorSql/bin/Debug/net48/ServidorSql.exe" $PORTA_SQL "$RAIZ/src/Status_Impressao.sql" "$1" &
   SERVIDOR=$!
   trap 'kill $SERVIDOR' EXIT
-  for i in $(seq 50); do (echo > /dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
+  for i in $(seq 50); do (echo > /dev/tcp/127.0.0.1/$PORTA_SQL) 2>/dev/null && break; sleep 0.2; done
 }
 case "$1" in
 test)
