@@ -301,7 +301,7 @@ Module Gerenciador_Impressao
         Dim Comando As String
         Dim Status_Abertura As Short
         Dim Buzzer As String
-        Dim CheckStatus As String
+        Dim PortaIP As String
         Dim Porta As String
         Dim i As Int16
 
@@ -323,10 +323,10 @@ Module Gerenciador_Impressao
         lblPortaAuxiliar.Text = Le_Linha(Texto_Arquivo.Text, 9) 'Porta Auxiliar
         lblModeloAuxiliar.Text = Le_Linha(Texto_Arquivo.Text, 10) 'Modelo Impressora Auxiliar
         Buzzer = Le_Linha(Texto_Arquivo.Text, 13) 'Buzzer
-        CheckStatus = Le_Linha(Texto_Arquivo.Text, 14) 'Check Status
+        PortaIP = Le_Linha(Texto_Arquivo.Text, 14) 'IP da impressora de rede (porta ETH)
         Dim Opcao_Impressao_DLL As String = UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "UsarDll", "0", "C:\Ms\MisterChefNet\misterchefnet.ini")
         If Opcao_Impressao_DLL = "1" And InStr(lblModelo.Text, "BEMATECH 4000") > 0 Then 'Impressão usando Dll - só funciona com a Bematech 4000
-            If Imprime_Arquivo_DLL(Texto_Arquivo.Text, lblPorta.Text, CheckStatus, lblModelo.Text, Buzzer, CheckSts) Then
+            If Imprime_Arquivo_DLL(Texto_Arquivo.Text, lblPorta.Text, PortaIP, lblModelo.Text, Buzzer, CheckSts) Then
                 Imprime_Arquivo = True
                 Exit Function
             End If
@@ -616,7 +616,7 @@ Module Gerenciador_Impressao
                 LinhaCompletaPedido = ""
                 For Contador = Contador To 1000
                     LinhaCompletaPedido = Leitor.ReadLine()
-                    If LinhaCompletaPedido = "" Then Exit For
+                    If LinhaCompletaPedido Is Nothing Then Exit For
                     If Left(LinhaCompletaPedido, 3) = "999" Then
                         Novo_Texto = Novo_Texto & LinhaCompletaPedido
                     Else

@@ -11,8 +11,8 @@ Public Class TestesModulo
     End Sub
 
     <Fact> Public Sub Altera_Linha_Troca_So_A_Linha_Pedida()
-        Altera_Linha("A" & vbCrLf & "B" & vbCrLf & "C" & vbCrLf & FimArquivo, "NOVO", 2, "alterado.txt")
-        Assert.Equal({"A", "NOVO", "C", "999"}, File.ReadAllLines("alterado.txt"))
+        Altera_Linha("A" & vbCrLf & "B" & vbCrLf & "C" & vbCrLf & vbCrLf & "D" & vbCrLf & FimArquivo, "NOVO", 2, "alterado.txt")
+        Assert.Equal({"A", "NOVO", "C", "", "D", "999"}, File.ReadAllLines("alterado.txt"))
     End Sub
 
     <Fact> Public Sub Lista_De_Impressos_Seleciona_A_Linha_E_Recomeca_Apos_Dez()
