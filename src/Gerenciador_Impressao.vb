@@ -6,11 +6,11 @@ Module Gerenciador_Impressao
     Public Mensagem As String
     Public GravaErro As Boolean = UsarCLS.CBool2(UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "Erro", "0", UsarCLS.arqConfig))
 
-    Public Function Formata_Booelano_Dados(ByVal valor As Boolean) As Integer
+    Public Function Formata_Booleano_Dados(ByVal valor As Boolean) As Integer
         If valor = True Then
-            Formata_Booelano_Dados = 1
+            Formata_Booleano_Dados = 1
         Else
-            Formata_Booelano_Dados = 0
+            Formata_Booleano_Dados = 0
         End If
 
     End Function

@@ -31,8 +31,8 @@ Public Class TestesModulo
         Assert.Equal("'D''AGUA  MESA 2'", Formata_Texto_Dados("d'agua, mesa 2"))
         Assert.Equal("CONVERT(DATETIME, '2026-3-05', 102)", Formata_Data_Dados("05/03/2026 10:20:30"))
         Assert.Equal("''", Formata_Data_Dados(""))
-        Assert.Equal(1, Formata_Booelano_Dados(True))
-        Assert.Equal(0, Formata_Booelano_Dados(False))
+        Assert.Equal(1, Formata_Booleano_Dados(True))
+        Assert.Equal(0, Formata_Booleano_Dados(False))
     End Sub
 
     <Fact> Public Sub PreencheCombo_Preenche_E_Seleciona()
