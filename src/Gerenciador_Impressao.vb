@@ -51,10 +51,10 @@ Module Gerenciador_Impressao
         If Lista.Items.Count >= 10 Then
             Lista.Items.Clear()
         End If
-        Dim lngNewItem As ListViewItem = New ListViewItem(Coluna1, Indice_Imagem)
-        lngNewItem.SubItems.Add(Coluna2)
-        lngNewItem.SubItems.Add(Coluna3)
-        Lista.Items.Add(lngNewItem)
+        Dim Novo_Item As ListViewItem = New ListViewItem(Coluna1, Indice_Imagem)
+        Novo_Item.SubItems.Add(Coluna2)
+        Novo_Item.SubItems.Add(Coluna3)
+        Lista.Items.Add(Novo_Item)
         Lista.EnsureVisible(Lista.Items.Count - 1)
         Lista.Items(Lista.Items.Count - 1).Selected = True
         Adiciona_Lista_Impressos = True
