@@ -19,7 +19,7 @@ Module Gerenciador_Impressao
             texto = Replace(texto, ",", " ")
             texto = Replace(texto, "'", "''")
         End If
-        Formata_Texto_Dados = "'" & Convert.ToString(texto).ToUpper() & "'"
+        Formata_Texto_Dados = "'" & texto.ToUpper() & "'"
     End Function
     Public Function Formata_Data_Dados(ByVal texto As String) As String
         If texto = "" Then
@@ -478,7 +478,7 @@ Module Gerenciador_Impressao
                 ElseIf Mid(Comando, 1, 3) = "998" Then
                     Comando = Mid(Comando, 4, Len(Comando) - 3)
                 End If
-                Dim TextoDeImpressao As String = ConvertToBin((Comando & vbLf))
+                Dim TextoDeImpressao As String = ConvertToBin(Comando & vbLf)
                 Dim Tentativa1 As Integer
                 Tentativa1 = 0
 
