@@ -568,7 +568,7 @@ Module Gerenciador_Impressao
         Try
             Ferramenta.Close()
         Catch Ex As Exception
-            Dim Definir_Buzzer As String = Ex.Message
+
         End Try
 
 
@@ -798,8 +798,6 @@ Module Gerenciador_Impressao
             Else
                 If Fecha_Porta_Bematech(Checagem) = False Then Exit Function
             End If
-            Dim Horario_Inicio As DateTime
-            Horario_Inicio = Now
             If Abre_Porta_Bematech(Porta, Checagem, PortaTCP) = False Then Exit Function
             Dim ComandoAvancoLinha As String
             Select Case Modelo
@@ -857,9 +855,6 @@ Module Gerenciador_Impressao
                 End If
 
                 If Fecha_Porta_Bematech(Checagem) = False Then Exit Function
-                Dim Horario_Fim As DateTime
-                Horario_Fim = Now
-                Dim Tempo_Impressao As String = CStr(Horario_Fim.Millisecond - Horario_Inicio.Millisecond)
                 Return True
 
             Catch exc As Exception
