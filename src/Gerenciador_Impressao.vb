@@ -1,7 +1,7 @@
 Imports System.IO
 Module Gerenciador_Impressao
     Public UsarCLS As ClassesMisterChefNet.ClasseFuncoesGerais = New ClassesMisterChefNet.ClasseFuncoesGerais()
-    Public AplicarDoEvents As String = UsarCLS.LeDadoArquivoIni("Gerenciador Impressao", "Doevents", "1", "C:\Ms\MisterChefNet\misterchefnet.ini")
+    Public AplicarDoEvents As String = UsarCLS.LeDadoArquivoIni("Gerenciador Impressao", "Doevents", "1", UsarCLS.arqConfig)
     Private Symbols() As String = Split("NUL,SOH,STX,ETX,EOT,ENQ,ACK,BEL,BS>,HT>,LF>,VT>,FF>,CR>,SO>,SI>,DLE,DC1,DC2,DC3,DC4,NAK,SYN,ETB,CAN,EM>,SUB,ESC,FS>,GS>,RS>,US>", ",")
     Public Mensagem As String
     Public GravaErro As Boolean = UsarCLS.CBool2(UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "Erro", "0", UsarCLS.arqConfig))
@@ -324,7 +324,7 @@ Module Gerenciador_Impressao
         lblModeloAuxiliar.Text = Le_Linha(Texto_Arquivo.Text, 10) 'Modelo Impressora Auxiliar
         Buzzer = Le_Linha(Texto_Arquivo.Text, 13) 'Buzzer
         PortaIP = Le_Linha(Texto_Arquivo.Text, 14) 'IP da impressora de rede (porta ETH)
-        Dim Opcao_Impressao_DLL As String = UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "UsarDll", "0", "C:\Ms\MisterChefNet\misterchefnet.ini")
+        Dim Opcao_Impressao_DLL As String = UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "UsarDll", "0", UsarCLS.arqConfig)
         If Opcao_Impressao_DLL = "1" And InStr(lblModelo.Text, "BEMATECH 4000") > 0 Then 'Impressão usando Dll - só funciona com a Bematech 4000
             If Imprime_Arquivo_DLL(Texto_Arquivo.Text, lblPorta.Text, PortaIP, lblModelo.Text, Buzzer, CheckSts) Then
                 Imprime_Arquivo = True
@@ -547,7 +547,7 @@ Module Gerenciador_Impressao
                 Select Case lblModelo.Text
                     Case "BEMATECH 4000 TH"
                         Dim ComandoBuzzer As String
-                        Dim OpcaoEsperaBuzzer As String = UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "BipExterno", "0", "C:\Ms\MisterChefNet\misterchefnet.ini")
+                        Dim OpcaoEsperaBuzzer As String = UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "BipExterno", "0", UsarCLS.arqConfig)
                         If OpcaoEsperaBuzzer = "0" Then
                             ComandoBuzzer = ""
                         Else
@@ -841,7 +841,7 @@ Module Gerenciador_Impressao
 
                 If Buzzer = "1" Then
                     Dim ComandoBuzzer As String
-                    Dim OpcaoEsperaBuzzer As String = UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "BipExterno", "0", "C:\Ms\MisterChefNet\misterchefnet.ini")
+                    Dim OpcaoEsperaBuzzer As String = UsarCLS.LeDadoArquivoIni("GERENCIADOR IMPRESSAO", "BipExterno", "0", UsarCLS.arqConfig)
                     If OpcaoEsperaBuzzer = "0" Then
                         ComandoBuzzer = ""
                         If Imprime_Comando_Bematech(ComandoBuzzer, "0") = False Then
